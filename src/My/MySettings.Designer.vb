@@ -44,4 +44,13 @@ Namespace My
             End Get
         End Property
     End Class
+
+    Friend Module MySettingsProperty
+
+        Friend ReadOnly Property Settings() As Global.mp3Converter.My.MySettings
+            Get
+                Return Global.mp3Converter.My.MySettings.Default
+            End Get
+        End Property
+    End Module
 End Namespace
