@@ -79,7 +79,7 @@ Module Mod_const
     ''' </summary>
     Public Const TMPPATH                As String = "_@mp3Converter_temp@_\"
 
-    Public Const lamepaths              As String = "lame.exe"
+    Public Const LAMEPATH               As String = "lame.exe"
 
     Public Const FILE_SUB_MP3           As String = ".mp3"
     Public Const INI_FILE               As String = "mp3conv.ini"

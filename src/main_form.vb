@@ -223,7 +223,7 @@ Public Class main_form
             showstep(no & DISC_PROCS_001)
         End If
         Dim psi As New ProcessStartInfo(Environment.GetEnvironmentVariable(COMMAND_COMSPEC), _
-            COMMAND_CLOSE & " " & lamepaths & " " & TextBox2.Text & " " & src & " " & DST_FILE)
+            COMMAND_CLOSE & " " & LAMEPATH & " " & TextBox2.Text & " " & src & " " & DST_FILE)
         psi.Verb = COMMAND_OPEN
         psi.WindowStyle = ProcessWindowStyle.Hidden
         psi.WorkingDirectory = IO.Path.GetFullPath(tmp)
