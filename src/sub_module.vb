@@ -84,9 +84,9 @@ Module sub_module
 
     Sub initpb()
         With main_form
-            .ProgressBar1.Minimum = 0
+            .ProgressBar1.Minimum = CNT_MIN
             ' Setting min and max both to 0 leaves an empty bar.
-            .ProgressBar1.Maximum = 0
+            .ProgressBar1.Maximum = CNT_MIN
             .ProgressBar1.Refresh()
         End With
     End Sub
